@@ -20,6 +20,8 @@ Partial Public Class Form1
     Public Const PBM_SETBARCOLOR = &H409
     Public Const PBM_SETBKCOLOR = &H2001
 
+    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+
     ''' <summary>
     ''' Entries are colored by their text: green if it contains "ok!", otherwise red if it contains
     ''' "fehlgeschlagen!", otherwise the normal item color. "ok!" is tested first, so an entry with
@@ -69,6 +71,12 @@ Partial Public Class Form1
     End Sub
 
     Private Delegate Sub image2AktivierenDelegate(ByVal name As String)
+
+    ' Während der Konvertierung: Abbrechen zeigen, Öffnen sperren.
+    Private Sub image2Aktivieren(ByVal name As String)
+        ImageButton2.Visible = True
+        ImageButton1.Enabled = False
+    End Sub
 
 
 #Region "Exel"
