@@ -19,6 +19,36 @@ Partial Public Class Form1
     Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
     Friend WithEvents ImageButton2 As VbPowerPack.ImageButton
 
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        thread = BackgroundWorker1
+        BalloonTipps()
+    End Sub
+
+    'Öffnen und konvertieren, der Dateidialog kommt aus DoWork
+    Private Sub ImageButton1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImageButton1.Click
+        BackgroundWorker1.RunWorkerAsync()
+    End Sub
+
+    Private Sub ImageButton2_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImageButton2.Click
+        abbruch = True
+    End Sub
+
+    'Tipp neben dem Button einblenden, solange die Maus darüber steht
+    Private Sub ImageButton_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImageButton1.MouseEnter, ImageButton2.MouseEnter
+        If sender Is ImageButton1 Then
+            frmToolTip.GlobalForm.lblToolTip.Text = "MSCONS-Datei öffnen und konvertieren"
+        Else
+            frmToolTip.GlobalForm.lblToolTip.Text = "Konvertierung abbrechen"
+        End If
+        frmToolTip.GlobalForm.Opacity = 0
+        frmToolTip.GlobalForm.Location = sender.PointToScreen(New Point(sender.Width + 5, 0))
+        frmToolTip.GlobalForm.Show()
+    End Sub
+
+    Private Sub ImageButton_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles ImageButton1.MouseLeave, ImageButton2.MouseLeave
+        frmToolTip.GlobalForm.Close()
+    End Sub
+
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Try
 

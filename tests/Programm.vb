@@ -14,13 +14,59 @@ Public Class Programm
         Hauptfenster = Warte(Function() Fenster(Of ZenlaRix.Form1)())
     End Sub
 
-    ' Das erste sichtbare Fenster eines Typs (Formulare anderer Threads eingeschlossen).
-    Public Shared Function Fenster(Of T As Form)() As T
+    ' Das erste sichtbare Fenster eines Typs, wahlweise mit diesem Titel (Formulare anderer Threads
+    ' eingeschlossen: die Dialoge zeigt DoWork auf dem Thread des BackgroundWorkers).
+    Public Shared Function Fenster(Of T As Form)(Optional ByVal titel As String = Nothing) As T
         Try
-            Return Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.IsHandleCreated AndAlso f.Visible)
+            Return Application.OpenForms.OfType(Of T).FirstOrDefault(Function(f) f.IsHandleCreated AndAlso f.Visible AndAlso (titel Is Nothing OrElse f.Text = titel))
         Catch
             Return Nothing
         End Try
+    End Function
+
+    Public Function Steuerelement(ByVal name As String) As Control
+        Return Hauptfenster.Controls(name)
+    End Function
+
+    Public Function Statuszeilen() As List(Of String)
+        Return AufUI(Hauptfenster, Function() CType(Steuerelement("ListBox1"), ListBox).Items.Cast(Of Object).Select(Function(z) CStr(z)).ToList)
+    End Function
+
+    ' Klickt "Öffnen..." und wählt die Datei im Dialog von DoWork.
+    Public Sub Oeffnen(ByVal datei As String)
+        Hauptfenster.BeginInvoke(New Action(AddressOf CType(Steuerelement("ImageButton1"), Button).PerformClick))
+        DateiAngeben("MSCONS-Datei öffnen:", datei)
+    End Sub
+
+    ' Trägt im Datei-Dialog den Pfad ein und bestätigt ihn.
+    Public Shared Sub DateiAngeben(ByVal titel As String, ByVal pfad As String)
+        Dim d As Form = Warte(Function() Fenster(Of Form)(titel))
+        d.Invoke(New Action(Sub()
+                                d.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = pfad
+                                CType(d.AcceptButton, Button).PerformClick()
+                            End Sub))
+    End Sub
+
+    Public Shared Sub Klicken(ByVal titel As String, ByVal button As String)
+        Dim d As Form = Warte(Function() Fenster(Of Form)(titel))
+        d.Invoke(New Action(AddressOf d.Controls.OfType(Of Button).First(Function(b) b.Text = button).PerformClick))
+    End Sub
+
+    ' Wartet, bis die letzte Statuszeile erscheint und die Buttons zurückgesetzt sind.
+    Public Sub WarteAufEnde(ByVal letzteZeile As String)
+        Warte(Function() Statuszeilen().LastOrDefault = letzteZeile)
+        Warte(Function() AufUI(Hauptfenster, Function() Not Steuerelement("ImageButton2").Visible AndAlso Steuerelement("ImageButton1").Enabled))
+    End Sub
+
+    ' Ordner neben dem Programm, in dem oeffnen.txt und speichern.txt liegen.
+    Public Shared ReadOnly Property Programmordner As String
+        Get
+            Return IO.Path.GetDirectoryName(GetType(ZenlaRix.Form1).Assembly.Location)
+        End Get
+    End Property
+
+    Public Shared Function NeuerOrdner() As String
+        Return IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath, "zenlarix-" & Guid.NewGuid.ToString("N"))).FullName
     End Function
 
     Public Shared Function Warte(Of T)(ByVal bedingung As Func(Of T), Optional ByVal sekunden As Integer = 60) As T

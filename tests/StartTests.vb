@@ -18,4 +18,22 @@ Public Class StartTests
                               Return True
                           End Function)
     End Sub
+
+    ' Maus über "Öffnen...": der Tipp erscheint daneben mit seinem Text; ein Klick schließt ihn.
+    <Fact>
+    Public Sub Tipp_erscheintUeberButtonUndSchliesstBeiKlick()
+        Dim f As Form = programm.Hauptfenster
+        Dim ereignis = Function(name As String) GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        f.Invoke(New Action(Sub() ereignis("OnMouseEnter").Invoke(programm.Steuerelement("ImageButton1"), {EventArgs.Empty})))
+        Dim tipp As Form = Programm.Warte(Function() Programm.Fenster(Of ZenlaRix.frmToolTip)())
+        Dim label As Control = tipp.Controls("lblToolTip")
+        Programm.AufUI(tipp, Function()
+                                 Assert.Equal("MSCONS-Datei öffnen und konvertieren", label.Text)
+                                 Assert.True(tipp.Left >= f.Left + programm.Steuerelement("ImageButton1").Right)
+                                 Assert.Equal(CInt(tipp.CreateGraphics.MeasureString(label.Text, tipp.Font).Width), tipp.Width)
+                                 ereignis("OnClick").Invoke(label, {EventArgs.Empty})
+                                 Return True
+                             End Function)
+        Assert.True(tipp.IsDisposed)
+    End Sub
 End Class

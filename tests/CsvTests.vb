@@ -1,0 +1,31 @@
+Imports System.IO
+Imports System.Text
+
+<Collection("Programm")>
+Public Class CsvTests
+    Private ReadOnly programm As Programm
+
+    Public Sub New(ByVal p As Programm)
+        programm = p
+    End Sub
+
+    <Fact>
+    Public Sub Csv_schreibtKopfUndViertelstundenUndMerktOrdner()
+        Dim ordner As String = Programm.NeuerOrdner
+        Dim ziel As String = Path.Combine(ordner, "ausgabe.csv")
+        programm.Oeffnen(MsconsDatei.Schreiben(ordner, "01067"))
+        Programm.Klicken("Format wählen", "CSV")
+        Programm.DateiAngeben("Datei speichern unter:", ziel)
+        programm.WarteAufEnde("CSV-Datei wurde erfolgreich abgespeichert... ok!")
+
+        Dim zeilen As String() = File.ReadAllLines(ziel, Encoding.Default)
+        Assert.Equal("Zeitstempel;1-1:1.29.0 [kW];1-1:2.29.0 [kW]; Zählpunkt", zeilen(0))
+        Assert.Equal(1 + 2 * 96, zeilen.Length)
+        Assert.Equal("01·01·2021 00:15;110,00;120,00;00000000000000001234", zeilen(1))
+        Assert.Equal("01·01·2021 13:30;110,53;120,53;00000000000000001234", zeilen(54))
+        Assert.Equal("02·01·2021 24:00;210,95;220,95;00000000000000001234", zeilen(192))
+        Assert.Equal(ordner, File.ReadAllText(Path.Combine(Programm.Programmordner, "oeffnen.txt")))
+        Assert.Equal(ordner, File.ReadAllText(Path.Combine(Programm.Programmordner, "speichern.txt")))
+        Assert.Contains("Daten wurden erstellt... ok!", programm.Statuszeilen)
+    End Sub
+End Class
