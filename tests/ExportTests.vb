@@ -1,0 +1,49 @@
+Imports System.IO
+
+<Collection("Programm")>
+Public Class ExportTests
+    Private ReadOnly programm As Programm
+
+    ' Qualifier je Viertelstunde reihum: wahrer Wert, Ersatzwert, fehlender Wert; dazu die Zeile
+    ' ihrer Farbe in der Legende (Spalte E).
+    Private Shared ReadOnly Qualifier As String() = {"220", "99", "ZZ"}
+    Private Shared ReadOnly Legendenzeile As Integer() = {2, 3, 5}
+
+    Public Sub New(ByVal p As Programm)
+        programm = p
+    End Sub
+
+    <Theory>
+    <InlineData("Excel", "xls", ".", "Interior.ColorIndex")>
+    <InlineData("Calc", "ods", ",", "CellBackColor")>
+    Public Sub Export_schreibtBlattJeZaehlpunktMitKopfRasterWertenUndFarben(ByVal format As String, ByVal endung As String, ByVal komma As String, ByVal farbe As String)
+        Dim ordner As String = Programm.NeuerOrdner
+        Dim ziel As String = Path.Combine(ordner, "ausgabe." & endung)
+        programm.Oeffnen(MsconsDatei.Schreiben(ordner, "10115", status:=Function(q) Qualifier(q Mod 3)))
+        Programm.Klicken("Format wählen", format)
+        Programm.DateiAngeben("MSCONS-Datei speichern unter:", ziel)
+        programm.WarteAufEnde(format & " im Hintergrund wird nun geschlossen... ok!")
+
+        Dim zeilen As String() = File.ReadAllLines(ziel)
+        Dim feld = Function(anfang As String, spalte As Integer) zeilen.First(Function(z) z.StartsWith(anfang)).Split(CChar(vbTab))(spalte - 1)
+        Assert.Equal("00000000000000001234", zeilen(0))
+        Assert.DoesNotContain(zeilen, Function(z) z.StartsWith("Tabelle"))
+        Assert.Equal("DE0000011011500000000000000001234", feld("Zählpunktbezeich", 3))
+        Assert.Equal("Deutschland", feld("Land:", 3))
+        Assert.Equal("10115 Berlin", feld("Postleitzahl:", 3))
+        Assert.Equal("Lastgang für beliebige Zeiträume", feld("Nachrichtentyp:", 3))
+
+        ' Raster 00:00 bis 24:00, je Tag und Kanal eine Spalte (C bis F) mit den Werten der Datei.
+        Dim raster As List(Of String) = zeilen.Where(Function(z) z Like "##:##" & vbTab & "##:##*").ToList
+        Assert.Equal(96, raster.Count)
+        Dim blatt As Tabellen.Blatt = Tabellen.Tabellentext.ZuletztGespeichert(0)
+        For q As Integer = 0 To 95
+            Dim werte = From t In {1, 2} From k In {1, 2} Select MsconsDatei.Wert(t, k, q).Replace(".", komma)
+            Dim zeit = Function(v As Integer) (v \ 4).ToString("00") & ":" & ((v Mod 4) * 15).ToString("00")
+            Assert.Equal(String.Join(vbTab, {zeit(q), zeit(q + 1)}.Concat(werte)), raster(q))
+            For spalte As Integer = 3 To 6
+                Assert.Equal(blatt.Zelle(Legendenzeile(q Mod 3), 5).Formate(farbe), blatt.Zelle(17 + q, spalte).Formate(farbe))
+            Next
+        Next
+    End Sub
+End Class
