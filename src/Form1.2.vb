@@ -504,7 +504,7 @@ Partial Public Class Form1
         sfd.OverwritePrompt = True
         Me.BringToFront()
         ' The folder is saved to speichern.txt even when writing the file failed.
-        If sfd.ShowDialog(Me) = DialogResult.OK Then
+        If dialogZeigen(Function() sfd.ShowDialog(Me)) = DialogResult.OK Then
             Try
                 ' Encoding.Default writes in the system ANSI code page, and that also applies to
                 ' umlauts and "·".
@@ -512,7 +512,7 @@ Partial Public Class Form1
                 Threading.Thread.Sleep(2000)
                 thread.ReportProgress(0, "CSV-Datei wurde erfolgreich abgespeichert... ok!")
             Catch ex As Exception
-                MsgBox(ex.Message)
+                dialogZeigen(Function() MsgBox(ex.Message))
             End Try
             'Speicherpath hinterlegen
             My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\speichern.txt", Path.GetDirectoryName(sfd.FileName), False, System.Text.Encoding.Default)

@@ -112,7 +112,7 @@ Partial Public Class Form1
                 xlSheet = xlBook.Sheets(i)
                 xlSheet.Name = powlist1.Item(i - 1)
             Catch
-                MessageBox.Show(Me, "Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", "Achtung!", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+                dialogZeigen(Function() MessageBox.Show(Me, "Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", "Achtung!", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1))
                 prozessAbschliessen()
                 thread.ReportProgress(0, ("Konvertierung... fehlgeschlagen!"))
                 Exit Sub
@@ -305,7 +305,7 @@ Partial Public Class Form1
 
         Me.BringToFront()
 
-        If exSave.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+        If dialogZeigen(Function() exSave.ShowDialog(Me)) = Windows.Forms.DialogResult.OK Then
             ' The dialog has already asked about overwriting, so Excel's own prompts are turned
             ' off for SaveAs and turned back on afterwards.
             xlAppHidden.DisplayAlerts = False
@@ -316,7 +316,7 @@ Partial Public Class Form1
                 ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
                 thread.ReportProgress(0, ("Excel-Datei wurde erfolgreich abgespeichert... ok!"))
             Catch ex As Exception
-                MsgBox(ex.Message)
+                dialogZeigen(Function() MsgBox(ex.Message))
             End Try
             xlAppHidden.DisplayAlerts = True
         Else

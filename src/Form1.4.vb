@@ -216,8 +216,8 @@ Partial Public Class Form1
                 calcDokument.Sheets.CopyByName("Tabelle3", blattname, i + 2)   'ganz wichtig! Indizes sind umgekehrt zu dem, was man sieht!!!
                 blatt = calcDokument.getSheets.getByIndex(i + 2) 'parameter = 1 beutetet blatt2 
             Catch ex As Exception
-                MessageBox.Show(Me, "Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", "Achtung!",
-                MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+                dialogZeigen(Function() MessageBox.Show(Me, "Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", "Achtung!",
+                MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1))
 
                 prozessAbschliessen()
                 thread.ReportProgress(0, "Konvertierung... fehlgeschlagen!")
@@ -422,7 +422,7 @@ Partial Public Class Form1
         saveFile.OverwritePrompt = True
         Me.BringToFront()
 
-        If saveFile.ShowDialog(Me) = DialogResult.OK Then
+        If dialogZeigen(Function() saveFile.ShowDialog(Me)) = DialogResult.OK Then
             Try
                 thread.ReportProgress(0, "Calc-Datei wurde erfolgreich abgespeichert...")
                 saveFile.FileName = Replace(saveFile.FileName, "\", "/")
@@ -430,7 +430,7 @@ Partial Public Class Form1
                 ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
                 thread.ReportProgress(0, "Calc-Datei wurde erfolgreich abgespeichert... ok!")
             Catch ex As Exception
-                MsgBox(ex.Message)
+                dialogZeigen(Function() MsgBox(ex.Message))
             End Try
         Else
             ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)

@@ -72,6 +72,12 @@ Partial Public Class Form1
 
     Private Delegate Sub image2AktivierenDelegate(ByVal name As String)
 
+    ' Dialoge aus DoWork laufen auf dem Thread des Fensters: unter Mono stürzt der X11-Treiber ab,
+    ' wenn ein zweiter Thread Dialoge zeigt, während das Fenster zeichnet.
+    Private Function dialogZeigen(ByVal dialog As Func(Of Object)) As Object
+        Return Invoke(dialog)
+    End Function
+
     ' Während der Konvertierung: Abbrechen zeigen, Öffnen sperren.
     Private Sub image2Aktivieren(ByVal name As String)
         ImageButton2.Visible = True

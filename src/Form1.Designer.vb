@@ -34,19 +34,19 @@ Partial Class Form1
         Me.ListBox1.FormattingEnabled = True
         Me.ListBox1.Location = New System.Drawing.Point(12, 12)
         Me.ListBox1.Name = "ListBox1"
-        Me.ListBox1.Size = New System.Drawing.Size(460, 186)
+        Me.ListBox1.Size = New System.Drawing.Size(460, 394)
         Me.ListBox1.TabIndex = 0
         '
         'ProgressBar1
         '
-        Me.ProgressBar1.Location = New System.Drawing.Point(12, 206)
+        Me.ProgressBar1.Location = New System.Drawing.Point(12, 414)
         Me.ProgressBar1.Name = "ProgressBar1"
         Me.ProgressBar1.Size = New System.Drawing.Size(460, 20)
         Me.ProgressBar1.TabIndex = 1
         '
         'TextBox1
         '
-        Me.TextBox1.Location = New System.Drawing.Point(12, 234)
+        Me.TextBox1.Location = New System.Drawing.Point(12, 442)
         Me.TextBox1.Name = "TextBox1"
         Me.TextBox1.ReadOnly = True
         Me.TextBox1.Size = New System.Drawing.Size(460, 20)
@@ -54,7 +54,7 @@ Partial Class Form1
         '
         'ImageButton1
         '
-        Me.ImageButton1.Location = New System.Drawing.Point(12, 262)
+        Me.ImageButton1.Location = New System.Drawing.Point(12, 470)
         Me.ImageButton1.Name = "ImageButton1"
         Me.ImageButton1.Size = New System.Drawing.Size(110, 28)
         Me.ImageButton1.TabIndex = 3
@@ -62,7 +62,7 @@ Partial Class Form1
         '
         'ImageButton2
         '
-        Me.ImageButton2.Location = New System.Drawing.Point(128, 262)
+        Me.ImageButton2.Location = New System.Drawing.Point(128, 470)
         Me.ImageButton2.Name = "ImageButton2"
         Me.ImageButton2.Size = New System.Drawing.Size(110, 28)
         Me.ImageButton2.TabIndex = 4
@@ -77,7 +77,7 @@ Partial Class Form1
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(484, 302)
+        Me.ClientSize = New System.Drawing.Size(484, 510)
         Me.Controls.Add(Me.ListBox1)
         Me.Controls.Add(Me.ProgressBar1)
         Me.Controls.Add(Me.TextBox1)

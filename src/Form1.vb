@@ -67,7 +67,7 @@ Partial Public Class Form1
             o.RestoreDirectory = True
             o.Title = "MSCONS-Datei öffnen:"
             Me.BringToFront()
-            o.ShowDialog(Me)
+            dialogZeigen(Function() o.ShowDialog(Me))
             Path = o.FileName
 
             ' An empty file name means the dialog was cancelled. The Finally block still calls
@@ -98,7 +98,7 @@ Partial Public Class Form1
 
                 For i As Integer = 0 To pflichtSegmente.Length - 1
                     If Not dateiText.Contains(pflichtSegmente(i)) Then
-                        MessageBox.Show(Me, "Bezeichner """ & pflichtSegmente(i) & """ fehlt in der MSCONS-Datei!", "Überprüfung nicht bestanden", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                        dialogZeigen(Function() MessageBox.Show(Me, "Bezeichner """ & pflichtSegmente(i) & """ fehlt in der MSCONS-Datei!", "Überprüfung nicht bestanden", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1))
                         ' Removes the last status line so it can be re-added with its outcome
                         ' ("ok!" or "fehlgeschlagen!").
                         ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
@@ -327,7 +327,7 @@ Partial Public Class Form1
                             ' CSV is offered. Cancel ends the run without converting.
                             If tzaehler > 254 Then
                                 Dim msgResult As DialogResult
-                                msgResult = MessageBox.Show(Me, "Ihre MSCONS-Datei überschreitet die zulässige Spaltenzahl von 255! Daher können Sie nur in das CSV-Format konvertieren!", "Achtung!", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
+                                msgResult = dialogZeigen(Function() MessageBox.Show(Me, "Ihre MSCONS-Datei überschreitet die zulässige Spaltenzahl von 255! Daher können Sie nur in das CSV-Format konvertieren!", "Achtung!", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1))
                                 If msgResult = DialogResult.OK Then
                                     ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
                                     thread.ReportProgress(0, "Überprüfung, wieviele Spalten benötigt werden... ok!")
@@ -356,7 +356,7 @@ Partial Public Class Form1
 
                     ' OK means CSV, Yes means Excel and No means Calc. Any other result ends as
                     ' failed.
-                    Select Case Dialog1.ShowDialog(Me)
+                    Select Case dialogZeigen(Function() Dialog1.ShowDialog(Me))
                         Case Windows.Forms.DialogResult.OK
                             konverterStatus = "Csv"
                             csvConvert(dateiText, Path)
@@ -381,7 +381,7 @@ Partial Public Class Form1
             Me.ImageButton1.Visible = True
 
         Catch ex As Exception
-            MsgBox(ex.Message)
+            dialogZeigen(Function() MsgBox(ex.Message))
         Finally
             ' Runs on every exit from the Try, including the early Exit Sub paths.
             prozessAbschliessen()

@@ -161,33 +161,19 @@ Namespace OpenOffice.Calc
     End Class
 
     Public Class CellRange
-        Private ReadOnly blatt As Blatt
-        Private ReadOnly bereich As (z1 As Integer, s1 As Integer, z2 As Integer, s2 As Integer)
+        Inherits Zellbereich
 
         Friend Sub New(ByVal b As Blatt, ByVal adresse As (Integer, Integer, Integer, Integer))
-            blatt = b
-            bereich = adresse
+            MyBase.New(b, adresse)
         End Sub
 
-        Private Sub Setzen(ByVal schluessel As String, ByVal wert As Object)
-            blatt.Setzen(bereich.z1, bereich.s1, bereich.z2, bereich.s2, schluessel, wert)
-        End Sub
-
+        ' Text und Zahl landen beide als Wert in der Zelle.
         Public Property [String] As Object
             Get
-                Return blatt.Zelle(bereich.z1, bereich.s1).Wert
+                Return Value
             End Get
             Set(ByVal wert As Object)
-                Setzen(Nothing, wert)
-            End Set
-        End Property
-
-        Public Property Value As Object
-            Get
-                Return blatt.Zelle(bereich.z1, bereich.s1).Wert
-            End Get
-            Set(ByVal wert As Object)
-                Setzen(Nothing, wert)
+                Value = wert
             End Set
         End Property
 

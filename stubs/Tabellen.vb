@@ -73,6 +73,30 @@ Namespace Tabellen
         End Function
     End Class
 
+    ' Ein rechteckiger Bereich eines Blattes, Grundlage der Bereiche beider Stand-ins.
+    Public Class Zellbereich
+        Protected ReadOnly blatt As Blatt
+        Protected ReadOnly bereich As (z1 As Integer, s1 As Integer, z2 As Integer, s2 As Integer)
+
+        Friend Sub New(ByVal b As Blatt, ByVal adresse As (Integer, Integer, Integer, Integer))
+            blatt = b
+            bereich = adresse
+        End Sub
+
+        Friend Sub Setzen(ByVal schluessel As String, ByVal wert As Object)
+            blatt.Setzen(bereich.z1, bereich.s1, bereich.z2, bereich.s2, schluessel, wert)
+        End Sub
+
+        Public Property Value As Object
+            Get
+                Return blatt.Zelle(bereich.z1, bereich.s1).Wert
+            End Get
+            Set(ByVal wert As Object)
+                Setzen(Nothing, wert)
+            End Set
+        End Property
+    End Class
+
     Public Module Tabellentext
         ' Die Blätter der zuletzt geschriebenen Datei, mit allen Formaten.
         Public Property ZuletztGespeichert As List(Of Blatt)

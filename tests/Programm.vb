@@ -38,9 +38,13 @@ Public Class Programm
         DateiAngeben("MSCONS-Datei öffnen:", datei)
     End Sub
 
+    Public Shared Function Dialog(ByVal titel As String) As Form
+        Return Warte(Function() Fenster(Of Form)(titel))
+    End Function
+
     ' Trägt im Datei-Dialog den Pfad ein und bestätigt ihn.
     Public Shared Sub DateiAngeben(ByVal titel As String, ByVal pfad As String)
-        Dim d As Form = Warte(Function() Fenster(Of Form)(titel))
+        Dim d As Form = Dialog(titel)
         d.Invoke(New Action(Sub()
                                 d.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle <> ComboBoxStyle.DropDownList).Text = pfad
                                 CType(d.AcceptButton, Button).PerformClick()
@@ -48,7 +52,7 @@ Public Class Programm
     End Sub
 
     Public Shared Sub Klicken(ByVal titel As String, ByVal button As String)
-        Dim d As Form = Warte(Function() Fenster(Of Form)(titel))
+        Dim d As Form = Dialog(titel)
         d.Invoke(New Action(AddressOf d.Controls.OfType(Of Button).First(Function(b) b.Text = button).PerformClick))
     End Sub
 
