@@ -98,6 +98,10 @@ Partial Public Class Form1
         Dim prozess As Integer = 0
         Dim i, j, k, l As Integer
 
+        'Prozesse, die seit dem Auflisten beendet wurden, überspringen (Mono liest ProcessName erst beim Zugriff).
+        If Not prozess1 Is Nothing Then prozess1 = Array.FindAll(prozess1, AddressOf prozessLaeuftNoch)
+        If Not prozess2 Is Nothing Then prozess2 = Array.FindAll(prozess2, AddressOf prozessLaeuftNoch)
+
         'Gehe die Liste der Executables f黵 Excel und Calc durch.
         If konverterStatus = "Excel" Then
             'Suche bei Excel ab.
@@ -171,6 +175,15 @@ Partial Public Class Form1
         ImageButton2.Visible = False
         ImageButton1.Enabled = True
     End Sub
+
+    'Liest den Namen einmal; ein inzwischen beendeter Prozess liefert keinen mehr.
+    Private Function prozessLaeuftNoch(ByVal p As Process) As Boolean
+        Try
+            Return p.ProcessName <> ""
+        Catch
+            Return False
+        End Try
+    End Function
 
 #End Region
 

@@ -46,4 +46,18 @@ Public Class ExportTests
             Next
         Next
     End Sub
+
+    ' Ein kurzer Prozess, der beim Öffnen von Excel schon lief und vor dem OK der Warnung endet, darf
+    ' prozessAbschliessen nicht aufhalten: danach ist der Start wieder frei.
+    <Fact>
+    Public Sub Excel_ungueltigerBlattname_meldetFehlerAuchWennEinProzessInzwischenEndete()
+        programm.Oeffnen(MsconsDatei.Schreiben(Programm.NeuerOrdner, "10115", zaehlpunktEnde:="AB/1"))
+        Programm.Dialog("Format wählen")
+        Dim kurz As Process = Process.Start("sleep", "3")
+        Programm.Klicken("Format wählen", "Excel")
+        Assert.Equal("Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", Programm.Meldung("Achtung!"))
+        kurz.WaitForExit()
+        Programm.Klicken("Achtung!", "OK")
+        programm.WarteAufEnde("Konvertierung... fehlgeschlagen!")
+    End Sub
 End Class

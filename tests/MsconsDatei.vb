@@ -8,16 +8,17 @@ Public Module MsconsDatei
         Return (tag * 100 + kanal * 10) & "." & viertelstunde.ToString("00")
     End Function
 
-    ' status gibt den Qualifier je Viertelstunde an (Standard "220", wahrer Wert).
+    ' status gibt den Qualifier je Viertelstunde an (Standard "220", wahrer Wert), zaehlpunktEnde die
+    ' letzten Zeichen der Zählpunktbezeichnung.
     Public Function Schreiben(ByVal ordner As String, ByVal plz As String, Optional ByVal mitUns As Boolean = True,
-                              Optional ByVal status As Func(Of Integer, String) = Nothing) As String
+                              Optional ByVal status As Func(Of Integer, String) = Nothing, Optional ByVal zaehlpunktEnde As String = "1234") As String
         Dim s As New List(Of String) From {
             "UNB+UNOC:3+9900000000001:500+9900000000002:500+210103:0800+ZR0001++TL",
             "UNH+1+MSCONS:D:04B:UN:2.2e", "BGM+7+MSI0001+9", "DTM+137:202101030800:203",
             "NAD+MS+9900000000001::293", "NAD+MR+9900000000002::293"}
         If mitUns Then s.Add("UNS+D")
         For tag As Integer = 1 To 2
-            s.Add("LOC+172+DE000001" & plz & "00000000000000001234")
+            s.Add("LOC+172+DE000001" & plz & "0000000000000000" & zaehlpunktEnde)
             s.Add("DTM+163:2021010" & tag & "0000:203")
             For kanal As Integer = 1 To 2
                 s.Add("LIN+" & kanal)

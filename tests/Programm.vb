@@ -42,6 +42,12 @@ Public Class Programm
         Return Warte(Function() Fenster(Of Form)(titel))
     End Function
 
+    ' Der Text einer MessageBox: Mono zeichnet ihn selbst, er steht im Feld msgbox_text.
+    Public Shared Function Meldung(ByVal titel As String) As String
+        Dim box As Form = Dialog(titel)
+        Return CStr(box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+    End Function
+
     ' Trägt im Datei-Dialog den Pfad ein und bestätigt ihn.
     Public Shared Sub DateiAngeben(ByVal titel As String, ByVal pfad As String)
         Dim d As Form = Dialog(titel)

@@ -9,10 +9,7 @@ Public Class PruefungTests
     <Fact>
     Public Sub FehlendesSegment_meldetFehlerUndGibtStartFrei()
         programm.Oeffnen(MsconsDatei.Schreiben(Programm.NeuerOrdner, "01067", mitUns:=False))
-        Dim box As Form = Programm.Dialog("Überprüfung nicht bestanden")
-        ' Mono zeichnet den Text der MessageBox selbst; er steht im Feld msgbox_text.
-        Dim text As String = CStr(box.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
-        Assert.Contains("""UNS+""", text)
+        Assert.Contains("""UNS+""", Programm.Meldung("Überprüfung nicht bestanden"))
         Programm.Klicken("Überprüfung nicht bestanden", "OK")
         programm.WarteAufEnde("Überprüfung, ob alle wichtigen Service-Segmente vorhanden... fehlgeschlagen!")
     End Sub
