@@ -115,22 +115,22 @@ Partial Public Class Form1
         'Überschrift (Name der Datei) erstellen....
         Dim ueberschrift As String = "Zeitstempel;"
 
-        ' az is a Byte, so the header loop covers at most 256 measurement points.
-        For az As Byte = 0 To myList.Count - 1
+        For az As Integer = 0 To myList.Count - 1
 
             If az > 0 Then
                 ueberschrift = ueberschrift & ";"
             End If
             ueberschrift = ueberschrift & myList.Item(az).ToString & " ["
             Try
-                ' These offsets reuse the field lengths left over from the last PIA segment
-                ' scanned. They are not recomputed for each entry.
-                If myList.Item(az).Substring(4 + ffffLength + ffLength, fLength) = "8" Or myList.Item(az).Substring(4 + ffffLength + ffLength, fLength) = "9" Then
-                    ' The ffLength digits index the unit table. A non-numeric or out-of-range
-                    ' index lands in the Catch.
-                    ueberschrift = ueberschrift & lastprofilDefinition(myList.Item(az).Substring(3 + ffffLength, ffLength))
+                ' C and D are read from this entry itself, which is built as A-B:C.D.E, so each
+                ' entry uses its own field lengths.
+                Dim felder As String() = myList.Item(az).Split("-"c, ":"c, "."c)
+                If felder(3) = "8" Or felder(3) = "9" Then
+                    ' The C digits index the unit table. A non-numeric or out-of-range index
+                    ' lands in the Catch.
+                    ueberschrift = ueberschrift & lastprofilDefinition(felder(2))
                 Else
-                    ueberschrift = ueberschrift & lastprofilDefinitionLM(myList.Item(az).Substring(3 + ffffLength, ffLength))
+                    ueberschrift = ueberschrift & lastprofilDefinitionLM(felder(2))
                 End If
             Catch
                 ueberschrift = ueberschrift & "keine Einheit bekannt!"
@@ -252,7 +252,7 @@ Partial Public Class Form1
             If zeileAnfang = -1 Then
                 zeileAnfang = endedatum
             End If
-            Dim schleifenPosi As Byte = 0
+            Dim schleifenPosi As Integer = 0
             Dim ErsteZeitIndex As Byte
             Dim lastprofil As New List(Of String)
             ' The +5 margin keeps the loop from reading the next LOC+ segment as part of this
@@ -344,7 +344,8 @@ Partial Public Class Form1
 
             '########################################################################################
             'Zeile-anfang finden und LO-Wert hinzufügen und Angehängten Quantity wert gleich normalisieren! (Rausstreichen)
-            For ID3 As Integer = 0 To (MesspunktgregJahr(0).Count - 2)
+            ' Ein Tag ohne Messwerte hat kein Profil und bekommt keine Zeile.
+            For ID3 As Integer = 0 To If(MesspunktgregJahr.Count = 0, -1, MesspunktgregJahr(0).Count - 2)
                 'Sucht die Option heraus, bei der es vollständige Datumsblöcke nicht gibt!
                 'Fall GM kompletten satz abholen
                 If abbruch = True Then
@@ -391,12 +392,12 @@ Partial Public Class Form1
                 'Das erste Datum eintragen!
                 If ErsteZeitIndex < 10 Then
                     ueberschrift = ueberschrift & eintrag & " 0" & ErsteZeitIndex & ":" & untzwergStr & ";"
-                    For ID2 As Byte = 0 To (myList.Count - 1)
+                    For ID2 As Integer = 0 To (myList.Count - 1)
                         If ID2 > 0 Then
                             ueberschrift = ueberschrift & ";"
                         End If
                         'In diesem Block wird durchlaufendes Datum dem nummerischen wr gegenübergestellt!
-                        For h As Byte = 0 To MesspunktgregJahr.Count - 1
+                        For h As Integer = 0 To MesspunktgregJahr.Count - 1
                             ' Each column takes the value from every profile whose name is
                             ' contained in the column name. When none matches, "0,0" is written.
                             ' Every matched profile must hold at least ID3 + 1 values.
@@ -417,13 +418,13 @@ Partial Public Class Form1
                 Else
                     ueberschrift = ueberschrift & eintrag & " " & ErsteZeitIndex & ":" & untzwergStr & ";"
 
-                    For ID2 As Byte = 0 To (myList.Count - 1)
+                    For ID2 As Integer = 0 To (myList.Count - 1)
                         If ID2 > 0 Then
                             ueberschrift = ueberschrift & ";"
                         End If
 
                         'In diesem Block wird durchlaufendes Datum dem nummerischen wr gegenübergestellt!
-                        For h As Byte = 0 To MesspunktgregJahr.Count - 1
+                        For h As Integer = 0 To MesspunktgregJahr.Count - 1
 
                             If myList(ID2).Contains(MesspunktgregJahr(h).Item(MesspunktgregJahr(h).Count - 1)) Then
                                 ueberschrift = ueberschrift & MesspunktgregJahr(h).Item(ID3)
@@ -441,13 +442,13 @@ Partial Public Class Form1
                 End If
                 'if Label updaten
 
-                ListBox1.Text = CInt(X + 1) & ". Tag wird geschrieben"
+                Invoke(Sub() ListBox1.Text = CInt(X + 1) & ". Tag wird geschrieben")
                 ueberpruefung = False
             Next ID3
 
 
             ' X is read before the next day, so the last day reports less than 100 percent.
-            thread.ReportProgress(CInt(((X / schreibListe.Count) * 100)), ListBox1.Text)
+            thread.ReportProgress(CInt(((X / schreibListe.Count) * 100)), Invoke(Function() ListBox1.Text))
 
             ' Profiles are rebuilt for every day.
             MesspunktgregJahr = New List(Of List(Of String))
@@ -502,7 +503,7 @@ Partial Public Class Form1
         ' The extension comes from the chosen filter.
         sfd.FileName = Path.GetFileNameWithoutExtension(dateiname)
         sfd.OverwritePrompt = True
-        Me.BringToFront()
+        Invoke(Sub() Me.BringToFront())
         ' The folder is saved to speichern.txt even when writing the file failed.
         If dialogZeigen(Function() sfd.ShowDialog(Me)) = DialogResult.OK Then
             Try

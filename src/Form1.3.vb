@@ -20,6 +20,7 @@ Partial Public Class Form1
         While allText.IndexOf("LOC+", zeile) > -1
             zeile = allText.IndexOf("LOC+", zeile)
             zeile = allText.IndexOf("'", zeile)
+            umbruch = 0
 
             Do While True
                 ' If the 20-character window holds a colon, it is moved one character further left
@@ -84,10 +85,10 @@ Partial Public Class Form1
         Try
             thread.ReportProgress(0, ("Öffne Excel im Hintergrund..."))
             xlAppHidden = CreateObject("Excel.Application")
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
             thread.ReportProgress(0, ("Öffne Excel im Hintergrund... ok!"))
         Catch
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
 
             thread.ReportProgress(0, ("Öffne Excel im Hintergrund... fehlgeschlagen!"))
             Exit Sub
@@ -139,7 +140,7 @@ Partial Public Class Form1
             xlSheet.Range("A2").Value = "Zählpunktbezeichnung:"
             xlSheet.Range("A2:B2").Merge()
             xlSheet.Range("A2:B2").HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
-            xlSheet.Range("C2").Value = locList(0)
+            xlSheet.Range("C2").Value = allText.Substring(allText.IndexOf(powlist1.Item(i - 1)) - 13, 33)
             xlSheet.Range("A3").Value = "Land:"
             xlSheet.Range("A3:B3").Merge()
             xlSheet.Range("A3:B3").HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
@@ -303,7 +304,7 @@ Partial Public Class Form1
         exSave.FileName = System.IO.Path.GetFileNameWithoutExtension(dateiname)
         exSave.OverwritePrompt = True
 
-        Me.BringToFront()
+        Invoke(Sub() Me.BringToFront())
 
         If dialogZeigen(Function() exSave.ShowDialog(Me)) = Windows.Forms.DialogResult.OK Then
             ' The dialog has already asked about overwriting, so Excel's own prompts are turned
@@ -312,20 +313,20 @@ Partial Public Class Form1
 
             Try
                 thread.ReportProgress(0, ("Excel-Datei wurde erfolgreich abgespeichert..."))
-                xlBook.SaveAs(exSave.FileName,,,,,,,,,)
-                ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                xlBook.SaveAs(exSave.FileName, Excel.XlFileFormat.xlExcel8,,,,,,,,)
+                Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                 thread.ReportProgress(0, ("Excel-Datei wurde erfolgreich abgespeichert... ok!"))
             Catch ex As Exception
                 dialogZeigen(Function() MsgBox(ex.Message))
             End Try
             xlAppHidden.DisplayAlerts = True
+            ' The folder of the chosen file is remembered for the next run in speichern.txt, next
+            ' to the program.
+            My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\speichern.txt", Path.GetDirectoryName(exSave.FileName), False, System.Text.Encoding.Default)
         Else
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
             thread.ReportProgress(0, ("Excel-Datei wurde erfolgreich abgespeichert... fehlgeschlagen!"))
         End If
-        ' The folder of the chosen file is remembered for the next run in speichern.txt, next to
-        ' the program.
-        My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\speichern.txt", Path.GetDirectoryName(exSave.FileName), False, System.Text.Encoding.Default)
 
         thread.ReportProgress(0, ("Excel im Hintergrund wird nun geschlossen..."))
 
@@ -340,7 +341,7 @@ Partial Public Class Form1
         NAR(xlAppHidden)
         System.GC.Collect()
         konverterStatus = ""
-        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
         thread.ReportProgress(0, ("Excel im Hintergrund wird nun geschlossen... ok!"))
     End Sub
 End Class

@@ -48,11 +48,11 @@ Partial Public Class Form1
         Do While allText.IndexOf("LOC+", aktuelleZeile) > -1
             aktuelleZeile = allText.IndexOf("LOC+", aktuelleZeile)
             aktuelleZeile = allText.IndexOf("'", aktuelleZeile)
+            anzahlAltePosition = 0
 
             Do
                 ' Take the 20 characters that end this many characters before the terminator. If
                 ' the window contains ":", it slides one more character left until it holds none.
-                ' The offset is never reset, so it carries over to every later LOC+ segment.
                 If allText.Substring(aktuelleZeile - 20 - anzahlAltePosition, 20).Contains(":") = False Then
                     aktuelleZeileNeu = allText.Substring(aktuelleZeile - 20 - anzahlAltePosition, 20)
                     Exit Do
@@ -152,10 +152,10 @@ Partial Public Class Form1
 
             ' Removing the last list entry lets the "... ok!" message replace the pending "..."
             ' message. The list must not be empty here, or RemoveAt throws.
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
             thread.ReportProgress(0, "Öffne Calc im Hintergrund... ok!")
         Catch
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
             thread.ReportProgress(0, "Öffne Calc im Hintergrund... fehlgeschlagen!")
             Exit Sub
         End Try
@@ -245,9 +245,10 @@ Partial Public Class Form1
             blatt.getCellRangeByName("A2:D5").CellBackColor = RGB(204, 255, 255)
             'Zählpunktbezeichnung
             blatt.getCellRangeByName("A2").String = "Zählpunktbezeichung:"
-            ' locList needs at least five entries. Index 3 is not used. Every sheet gets the same
-            ' header values.
-            blatt.getCellRangeByName("C2").String = locList(0)
+            ' locList needs at least five entries. Index 3 is not used. C2 holds the full ID of this
+            ' sheet's point: the 13 characters before its name and the name; the other header values
+            ' are the same on every sheet.
+            blatt.getCellRangeByName("C2").String = allText.Substring(allText.IndexOf(altePositionListe.Item(i - 1)) - 13, 33)
             '------NAD------
             '+Postleitzahl+Land
             blatt.getCellRangeByName("A3:B3").Merge(True)
@@ -420,27 +421,27 @@ Partial Public Class Form1
 
 
         saveFile.OverwritePrompt = True
-        Me.BringToFront()
+        Invoke(Sub() Me.BringToFront())
 
         If dialogZeigen(Function() saveFile.ShowDialog(Me)) = DialogResult.OK Then
             Try
                 thread.ReportProgress(0, "Calc-Datei wurde erfolgreich abgespeichert...")
                 saveFile.FileName = Replace(saveFile.FileName, "\", "/")
                 calcDokument.storeToURL("file:///" & saveFile.FileName, oPropertyValueArray)
-                ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                 thread.ReportProgress(0, "Calc-Datei wurde erfolgreich abgespeichert... ok!")
             Catch ex As Exception
                 dialogZeigen(Function() MsgBox(ex.Message))
             End Try
+
+            '-----Speicherort für Calc in die Textdatei schreiben------
+
+            My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\speichern.txt", Path.GetDirectoryName(saveFile.FileName), False, System.Text.Encoding.Default)
         Else
-            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
             thread.ReportProgress(0, "Calc-Datei wurde erfolgreich abgespeichert... fehlgeschlagen!")
         End If
 
-
-        '-----Speicherort für Calc in die Textdatei schreiben------
-
-        My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\speichern.txt", Path.GetDirectoryName(saveFile.FileName), False, System.Text.Encoding.Default)
 
         thread.ReportProgress(0, "Calc im Hintergrund wird nun geschlossen...")
 
@@ -453,7 +454,7 @@ Partial Public Class Form1
         konverterTeil = Nothing
 
         konverterStatus = ""
-        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
         thread.ReportProgress(0, "Calc im Hintergrund wird nun geschlossen... ok!")
     End Sub
 

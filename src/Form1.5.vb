@@ -252,7 +252,7 @@ Partial Public Class Form1
             End If
         Loop
         ' RemoveAt needs at least one entry in ListBox1; on an empty list it throws.
-        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
         thread.ReportProgress(fortschritt, "OBIS-Kennzahldaten ermitteln... ok!")
         '###################################################################################################################################
         '#   1.Lies die Anzahl der Spalten, also alle Tage in der Legende und füge sie in das Array "allTage" übergebene 
@@ -304,9 +304,11 @@ Partial Public Class Form1
 
                 Dim positionDTM As Integer = allText.IndexOf("DTM+163:", position)
                 positionUNT = allText.IndexOf("UNT+", position)
+                If positionUNT = -1 Then positionUNT = allText.Length
                 If positionDTM = -1 Then
                     ' With a single date there is no next DTM+163, so the end of the message at
-                    ' UNT+ becomes the limit for counting LIN+.
+                    ' UNT+ becomes the limit for counting LIN+. A point's part cut off before the
+                    ' next point has no UNT+, so there the end of the part is the limit.
                     positionDTM = positionUNT 'Es kann vorkommen, dass in der Datei nur ein Datum steht, dies wird überprüft.
                 End If
 
@@ -326,7 +328,7 @@ Partial Public Class Form1
                 Exit Do
             End If
         Loop
-        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
         thread.ReportProgress(fortschritt, "Anzahl der zu schreibenden Spalten ermitteln... ok!")
 
 
@@ -380,7 +382,7 @@ Partial Public Class Form1
                 position = allText.IndexOf("'", position)
             End If
 
-            If allText.Substring(position - zeitFloatPositionStart - 1, 1).ToUpper.Contains("K") Then
+            If allText.Substring(position - 3, 1).ToUpper.Contains("K") Then
 
                 ' In this branch the three characters before the terminator are left out of the
                 ' value.
@@ -461,7 +463,7 @@ Partial Public Class Form1
             End Try
         Loop
 
-        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
         thread.ReportProgress(fortschritt, "Alle Viertelstundenwerte ermitteln... ok!")
         '######################################
         '#           Schreibvorgang
@@ -558,34 +560,30 @@ Partial Public Class Form1
                         ukenn1a = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1), 3)
 
                         ' The qualifier starts at the first "+" after index 0. A known status code
-                        ' sets the fill and cuts the suffix off; an unknown code keeps its suffix
-                        ' until the Regex below.
+                        ' sets the fill of the row the value is written to and cuts the suffix off;
+                        ' an unknown code keeps its suffix until the Regex below.
                         If ukenn1a = "+22" Then    '1A
-                            oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).Interior.ColorIndex = 35
+                            oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 35
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+46" Then
-                            oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).Interior.ColorIndex = 35
+                            oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 35
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+99" Then
-                            oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).Interior.ColorIndex = 44
+                            oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 44
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+26" Then
-                            oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).Interior.ColorIndex = 45
+                            oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 45
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+ZZ" Then
-                            oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).Interior.ColorIndex = 3
+                            oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 3
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         End If
                         oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
                         oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).NumberFormat = "General"
-                        ' The per-value formatting reaches only row 91 + 17 = 108, but the shifted
-                        ' values end at 91 + 21 = 112. Rows 109 to 112 are therefore formatted
-                        ' here.
+                        ' The per-value alignment and number format reach only row 91 + 17 = 108,
+                        ' but the shifted values end at 91 + 21 = 112. Rows 109 to 112 therefore
+                        ' get them here; their fill comes from their own status codes above.
                         If tagesQHzaehler = 91 Then
-                            oSheet.Cells(tagesQHzaehler + 18, aktueleSpalte + 2).Interior.ColorIndex = 35   '1A
-                            oSheet.Cells(tagesQHzaehler + 19, aktueleSpalte + 2).Interior.ColorIndex = 35   'Min
-                            oSheet.Cells(tagesQHzaehler + 20, aktueleSpalte + 2).Interior.ColorIndex = 35   'Max
-                            oSheet.Cells(tagesQHzaehler + 21, aktueleSpalte + 2).Interior.ColorIndex = 35   'Mittel
                             oSheet.Cells(tagesQHzaehler + 18, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
                             oSheet.Cells(tagesQHzaehler + 19, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
                             oSheet.Cells(tagesQHzaehler + 20, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
@@ -759,7 +757,7 @@ Partial Public Class Form1
                 '----------------------------------------------------------
                 '----------------------------------------------------------
 
-                oSheet.getColumns.getByIndex(aktueleSpalte + 2).Width = 6000
+                oSheet.getColumns.getByIndex(aktueleSpalte + 1).Width = 6000
 
                 '----------------------------------------------------------
                 '----------------------------------------------------------
@@ -825,31 +823,28 @@ Partial Public Class Form1
                         ukenn1a = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1), 3)
 
                         If ukenn1a = "+22" Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).CellBackColor = RGB(204, 255, 204)
+                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + If(tagesQHzaehler < 8, 16, 20)).CellBackColor = RGB(204, 255, 204)
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+46" Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).CellBackColor = RGB(204, 255, 204)
+                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + If(tagesQHzaehler < 8, 16, 20)).CellBackColor = RGB(204, 255, 204)
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+99" Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).CellBackColor = RGB(0, 204, 255)
+                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + If(tagesQHzaehler < 8, 16, 20)).CellBackColor = RGB(0, 204, 255)
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+26" Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).CellBackColor = RGB(0, 153, 255)
+                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + If(tagesQHzaehler < 8, 16, 20)).CellBackColor = RGB(0, 153, 255)
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         ElseIf ukenn1a = "+ZZ" Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).CellBackColor = RGB(0, 0, 255)
+                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + If(tagesQHzaehler < 8, 16, 20)).CellBackColor = RGB(0, 0, 255)
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         End If
 
                         oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).HoriJustify = 2 ' Center
                         oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 16).NumberFormat = 5106
                         ' Rows 108 to 111 receive the last four shifted values but lie beyond the
-                        ' per-value formatting, which ends at row 107.
+                        ' per-value alignment and number format, which end at row 107. Their fill
+                        ' comes from their own status codes above.
                         If tagesQHzaehler = 91 Then
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 17).CellBackColor = RGB(204, 255, 204)
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 18).CellBackColor = RGB(204, 255, 204)
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 19).CellBackColor = RGB(204, 255, 204)
-                            oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 20).CellBackColor = RGB(204, 255, 204)
                             oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 17).HoriJustify = 2 ' Center 
                             oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 18).HoriJustify = 2 ' Center 
                             oSheet.getCellByPosition(aktueleSpalte + 1, tagesQHzaehler + 19).HoriJustify = 2 ' Center 
@@ -992,12 +987,12 @@ Partial Public Class Form1
                 End If
 
             End If
-            ListBox1.Text = "Blatt " & blattNummer & ": " & aktueleSpalte & ". Spalte wird geschrieben, Tag hat " & kumuTexte(aktueleSpalte - 1).Count & " Viertelstundenwerte"
+            Invoke(Sub() ListBox1.Text = "Blatt " & blattNummer & ": " & aktueleSpalte & ". Spalte wird geschrieben, Tag hat " & kumuTexte(aktueleSpalte - 1).Count & " Viertelstundenwerte")
             ' Places this sheet's share inside its slice of all sheets. Sheet 2 of 4 at column 5
             ' of 10 gives (0.5 / 4 + 1 / 4) * 100 = 37.5, which the Integer assignment rounds to
             ' 38. allTage.Count cannot be 0 here, because the loop would not run.
             aktList = ((((aktueleSpalte / allTage.Count) * 1) / blattAnzahl) + ((blattNummer - 1) / blattAnzahl)) * 100
-            thread.ReportProgress(aktList, ListBox1.Text)
+            thread.ReportProgress(aktList, Invoke(Function() ListBox1.Text))
         Next aktueleSpalte
     End Sub
 

@@ -167,13 +167,13 @@ Partial Public Class Form1
 
         ' Status, cancel flag and buttons are reset whether or not a process was found, so a new
         ' conversion can be started.
-        TextBox1.Text = ""
+        Invoke(Sub() TextBox1.Text = "")
 
         konverterStatus = ""
         abbruch = False
 
-        ImageButton2.Visible = False
-        ImageButton1.Enabled = True
+        Invoke(Sub() ImageButton2.Visible = False)
+        Invoke(Sub() ImageButton1.Enabled = True)
     End Sub
 
     'Liest den Namen einmal; ein inzwischen beendeter Prozess liefert keinen mehr.

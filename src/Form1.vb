@@ -66,7 +66,7 @@ Partial Public Class Form1
             o.FilterIndex = 1
             o.RestoreDirectory = True
             o.Title = "MSCONS-Datei öffnen:"
-            Me.BringToFront()
+            Invoke(Sub() Me.BringToFront())
             dialogZeigen(Function() o.ShowDialog(Me))
             Path = o.FileName
 
@@ -84,10 +84,12 @@ Partial Public Class Form1
 
                 Dim dateiText As String
                 dateiText = MSCONSDatei1.ReadToEnd
-                TextBox1.Text = Path
+                ' Steuerelemente ändert der Worker nur über Invoke auf dem Thread des Fensters; so kommt
+                ' jedes Entfernen einer Statuszeile nach den zuvor gemeldeten Zeilen an.
+                Invoke(Sub() TextBox1.Text = Path)
                 Dim pflichtSegmente As String() = {"UNB+", "UNH+", "BGM+", "DTM+", "UNS+", "UNT+", "UNZ+"}
                 Dim zaehlerSegmente As Integer
-                ListBox1.Items.Clear()
+                Invoke(Sub() ListBox1.Items.Clear())
                 zaehlerSegmente = 0
 
 
@@ -101,12 +103,12 @@ Partial Public Class Form1
                         dialogZeigen(Function() MessageBox.Show(Me, "Bezeichner """ & pflichtSegmente(i) & """ fehlt in der MSCONS-Datei!", "Überprüfung nicht bestanden", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1))
                         ' Removes the last status line so it can be re-added with its outcome
                         ' ("ok!" or "fehlgeschlagen!").
-                        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                         thread.ReportProgress(0, "Überprüfung, ob alle wichtigen Service-Segmente vorhanden... fehlgeschlagen!")
                         Exit Sub
                     Else
                         If i = pflichtSegmente.Length - 1 Then
-                            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                             thread.ReportProgress(0, "Überprüfung, ob alle wichtigen Service-Segmente vorhanden... ok!")
                         End If
                     End If
@@ -116,7 +118,7 @@ Partial Public Class Form1
                 'Lokation zum Zähler
                 zaehlerSegmente = 0
 
-                If Not dateiText.IndexOf("LOC+", zaehlerSegmente) = Nothing Then
+                If Not dateiText.IndexOf("LOC+", zaehlerSegmente) = -1 Then
                     zaehlerSegmente = dateiText.IndexOf("LOC+", zaehlerSegmente)
                     zaehlerSegmente = dateiText.IndexOf("'", zaehlerSegmente)
                     Dim z As Integer = 0
@@ -189,7 +191,7 @@ Partial Public Class Form1
                                 End If
 
                                 If suchiterationen = 3600 Then
-                                    ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                                    Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                                     thread.ReportProgress(0, "Ermittle Stadt aus PLZ... (Suche dauert länger an!)")
                                 End If
 
@@ -199,9 +201,9 @@ Partial Public Class Form1
                     End Using
 
                     If Not stadt = "" Then
-                        ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                        Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                         thread.ReportProgress(0, "Ermittle Stadt aus PLZ... ok!")
-                    Else : ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                    Else : Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                         thread.ReportProgress(0, "Ermittle Stadt aus PLZ... fehlgeschlagen!")
                     End If
 
@@ -214,12 +216,12 @@ Partial Public Class Form1
                     For i As Integer = 0 To infoDaten.Count - 1
                         If infoDaten(i) = Nothing Then
                             System.Threading.Thread.Sleep(500)
-                            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                             thread.ReportProgress(0, "Überprüfung, ob alle Lokationsdaten vorhanden... fehlgeschlagen!")
                         End If
                         If i = infoDaten.Count - 1 Then
                             System.Threading.Thread.Sleep(500)
-                            ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                            Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                             thread.ReportProgress(0, "Überprüfung, ob alle Lokationsdaten vorhanden... ok!")
                         End If
                     Next
@@ -329,7 +331,7 @@ Partial Public Class Form1
                                 Dim msgResult As DialogResult
                                 msgResult = dialogZeigen(Function() MessageBox.Show(Me, "Ihre MSCONS-Datei überschreitet die zulässige Spaltenzahl von 255! Daher können Sie nur in das CSV-Format konvertieren!", "Achtung!", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1))
                                 If msgResult = DialogResult.OK Then
-                                    ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                                    Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                                     thread.ReportProgress(0, "Überprüfung, wieviele Spalten benötigt werden... ok!")
                                     konverterStatus = "Csv"
                                     csvConvert(dateiText, Path)
@@ -345,13 +347,13 @@ Partial Public Class Form1
                     End While
                 Next
 
-                Me.BringToFront()
+                Invoke(Sub() Me.BringToFront())
 
                 ' After the loop this holds the last part's count. When CSV was already chosen
                 ' above it is 255, so the format dialog is skipped.
                 If tzaehler < 255 Then
 
-                    ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
+                    Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
                     thread.ReportProgress(0, "Überprüfung, wieviele Spalten benötigt werden... ok!")
 
                     ' OK means CSV, Yes means Excel and No means Calc. Any other result ends as
@@ -372,13 +374,13 @@ Partial Public Class Form1
                 End If
 
                 If abbruch = True Then prozessAbschliessen()
-                Me.TextBox1.Text = ""
+                Invoke(Sub() Me.TextBox1.Text = "")
                 konverterStatus = ""
                 abbruch = False
 
             End Using
-            Me.ImageButton2.Visible = False
-            Me.ImageButton1.Visible = True
+            Invoke(Sub() Me.ImageButton2.Visible = False)
+            Invoke(Sub() Me.ImageButton1.Visible = True)
 
         Catch ex As Exception
             dialogZeigen(Function() MsgBox(ex.Message))

@@ -66,14 +66,18 @@ Public Class frmToolTip
     Private Sub frmToolTip_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' MeasureString returns Single; the assignment rounds it to whole pixels. The window takes
         ' the size of the label text in the form's font.
-        Me.Width = Me.CreateGraphics.MeasureString(lblToolTip.Text, Me.Font).Width
-        Me.Height = Me.CreateGraphics.MeasureString(lblToolTip.Text, Me.Font).Height
+        Using g As Graphics = Me.CreateGraphics
+            Me.Width = g.MeasureString(lblToolTip.Text, Me.Font).Width
+            Me.Height = g.MeasureString(lblToolTip.Text, Me.Font).Height
+        End Using
     End Sub
 
     Private Sub frmToolTip_LocationChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.LocationChanged
         ' Measured again on every move, so text set before repositioning also resizes the window.
-        Me.Width = Me.CreateGraphics.MeasureString(lblToolTip.Text, Me.Font).Width
-        Me.Height = Me.CreateGraphics.MeasureString(lblToolTip.Text, Me.Font).Height
+        Using g As Graphics = Me.CreateGraphics
+            Me.Width = g.MeasureString(lblToolTip.Text, Me.Font).Width
+            Me.Height = g.MeasureString(lblToolTip.Text, Me.Font).Height
+        End Using
     End Sub
 
     Private Sub frmToolTip_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
@@ -82,14 +86,17 @@ Public Class frmToolTip
         g = e.Graphics
 
         'Rahmenfarbe/Linie oben (line)
-        g.DrawLine(New Pen(Color.FromArgb(86, 125, 176)), 0, 0, Me.Width - 1, 0)
+        Using rahmen As New Pen(Color.FromArgb(86, 125, 176))
+            g.DrawLine(rahmen, 0, 0, Me.Width - 1, 0)
+        End Using
         'Textschatten nachempfunden
         g.DrawLine(Pens.White, 0, 1, Me.Width - 1, 1)
 
         ' Und erstelle den obren Gradienten zum Hintergrund
         Dim recTopGradient As New Rectangle
         ' The upper third gets the first gradient. For example, Height 17 gives Int(16 / 3) = 5
-        ' rows, and the second gradient fills the remaining 12 rows from row 5 down.
+        ' rows, of which the fill covers rows 2 to 4 below the two lines, and the second gradient
+        ' fills the remaining 12 rows from row 5 down.
         Dim intHeight As Integer = Int((Me.Height - 1) / 3)
         recTopGradient.Width = Me.Width
         recTopGradient.X = 0
@@ -101,12 +108,13 @@ Public Class frmToolTip
                                                Color.FromArgb(199, 220, 248), _
                                                LinearGradientMode.Vertical)
 
-        'Fühlle ihn
+        'Fühlle ihn, unter Rahmenlinie und Textschatten (Zeilen 0 und 1)
         g.FillRectangle(brushHG, _
                         recTopGradient.X, _
-                        recTopGradient.Y, _
+                        recTopGradient.Y + 2, _
                         recTopGradient.Width, _
-                        recTopGradient.Height)
+                        recTopGradient.Height - 2)
+        brushHG.Dispose()
 
         'Setze Recheck-Eigenschaften
         recTopGradient.Y += intHeight
@@ -124,6 +132,7 @@ Public Class frmToolTip
                         recTopGradient.Y, _
                         recTopGradient.Width, _
                         recTopGradient.Height)
+        brushHG.Dispose()
 
     End Sub
 

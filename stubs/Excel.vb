@@ -11,6 +11,11 @@ Namespace Microsoft.Office.Interop.Excel
         xlHAlignRight = -4152
     End Enum
 
+    Public Enum XlFileFormat
+        xlOpenXMLWorkbook = 51
+        xlExcel8 = 56
+    End Enum
+
     <ProgId("Excel.Application")>
     Public Class Application
         Public Property Visible As Boolean = True
@@ -55,6 +60,12 @@ Namespace Microsoft.Office.Interop.Excel
                           Optional ByVal CreateBackup As Object = Nothing, Optional ByVal AccessMode As Object = Nothing,
                           Optional ByVal ConflictResolution As Object = Nothing, Optional ByVal AddToMru As Object = Nothing,
                           Optional ByVal TextCodepage As Object = Nothing)
+            ' Wie ein aktuelles Excel: ohne FileFormat wird eine neue Mappe als xlOpenXMLWorkbook (.xlsx)
+            ' gespeichert, und eine Endung, die nicht zum Format passt, lässt SaveAs scheitern.
+            Dim endung As String = If(If(FileFormat, XlFileFormat.xlOpenXMLWorkbook) = XlFileFormat.xlExcel8, ".xls", ".xlsx")
+            If Not IO.Path.GetExtension(CStr(Filename)).Equals(endung, StringComparison.OrdinalIgnoreCase) Then
+                Throw New COMException("Die Dateierweiterung passt nicht zum gewählten Dateiformat.")
+            End If
             Tabellentext.Schreiben(CStr(Filename), Sheets.Liste)
         End Sub
 
