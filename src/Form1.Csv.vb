@@ -15,9 +15,9 @@ Partial Public Class Form1
         Dim schrittung As Integer = 0
         '########################################################################################
         'Herrausfiltern der im File enthalten Messpunkte...
-        Dim ffffLength As Byte
-        Dim ffLength As Byte
-        Dim fLength As Byte
+        Dim laengeB As Byte
+        Dim laengeC As Byte
+        Dim laengeD As Byte
 
         Dim zaehlerpunkt As String = ""
         Dim startPIA As Integer = 0
@@ -34,32 +34,32 @@ Partial Public Class Form1
                 ' It is only used to measure the field lengths.
                 zaehlerpunkt = allText.Substring(startPIA + 6, allText.IndexOf("'", startPIA) - startPIA - 5)
                 'Ermittlung der Länge, (durch Fehler entstehen oft sehr große Zähler, welche die Messgröße erhalten haben, dies kann zum verfälschten Ergebniss führen!)
-                Dim ffff As Byte = 1
-                Dim fff As Byte = 1
+                Dim laengeA As Byte = 1
+                Dim laengeE As Byte = 1
                 ' Each field is one or two characters long, depending on whether two digits follow
                 ' one another at that position.
                 If IsNumeric(zaehlerpunkt.Substring(2, 1)) And IsNumeric(zaehlerpunkt.Substring(3, 1)) Then
-                    ffffLength = 2
+                    laengeB = 2
                 Else
-                    ffffLength = 1
+                    laengeB = 1
                 End If
-                If IsNumeric(zaehlerpunkt.Substring(4 + ffffLength, 1)) And IsNumeric(zaehlerpunkt.Substring(5 + ffffLength, 1)) Then
-                    ffLength = 2
+                If IsNumeric(zaehlerpunkt.Substring(4 + laengeB, 1)) And IsNumeric(zaehlerpunkt.Substring(5 + laengeB, 1)) Then
+                    laengeC = 2
                 Else
-                    ffLength = 1
+                    laengeC = 1
                 End If
-                If IsNumeric(zaehlerpunkt.Substring(5 + ffffLength + ffLength, 1)) And IsNumeric(zaehlerpunkt.Substring(6 + ffffLength + ffLength, 1)) Then
-                    fLength = 2
+                If IsNumeric(zaehlerpunkt.Substring(5 + laengeB + laengeC, 1)) And IsNumeric(zaehlerpunkt.Substring(6 + laengeB + laengeC, 1)) Then
+                    laengeD = 2
                 Else
-                    fLength = 1
+                    laengeD = 1
                 End If
 
                 'Messgröße rausfiltern
-                zaehlerpunkt = allText.Substring(startPIA + 6, ffff) _
-                    & "-" & allText.Substring(startPIA + 8, ffffLength) _
-                    & ":" & allText.Substring(startPIA + 10 + ffffLength, ffLength) _
-                    & "." & allText.Substring(startPIA + 11 + ffffLength + ffLength, fLength) _
-                    & "." & allText.Substring(startPIA + 12 + ffffLength + ffLength + fLength, fff)
+                zaehlerpunkt = allText.Substring(startPIA + 6, laengeA) _
+                    & "-" & allText.Substring(startPIA + 8, laengeB) _
+                    & ":" & allText.Substring(startPIA + 10 + laengeB, laengeC) _
+                    & "." & allText.Substring(startPIA + 11 + laengeB + laengeC, laengeD) _
+                    & "." & allText.Substring(startPIA + 12 + laengeB + laengeC + laengeD, laengeE)
 
                 ' The header needs each point once, and the sort sets the column order by string
                 ' comparison.
@@ -120,7 +120,7 @@ Partial Public Class Form1
             If az > 0 Then
                 ueberschrift = ueberschrift & ";"
             End If
-            ueberschrift = ueberschrift & myList.Item(az).ToString & " ["
+            ueberschrift = ueberschrift & myList.Item(az) & " ["
             Try
                 ' C and D are read from this entry itself, which is built as A-B:C.D.E, so each
                 ' entry uses its own field lengths.
@@ -175,30 +175,30 @@ Partial Public Class Form1
                     zaehlerpunkt = allText.Substring(zeilenzhlPIA + 6, allText.IndexOf("'", zeilenzhlPIA) - zeilenzhlPIA - 5)
 
                     'Ermittlung der Länge, (durch Fehler entstehen oft sehr große Zähler, welche die Messgröße erhalten haben, dies kann zum verfälschten Ergebniss führen!)
-                    Dim ffff As Byte = 1
-                    Dim fff As Byte = 1
+                    Dim laengeA As Byte = 1
+                    Dim laengeE As Byte = 1
                     If IsNumeric(zaehlerpunkt.Substring(2, 1)) And IsNumeric(zaehlerpunkt.Substring(3, 1)) Then
-                        ffffLength = 2
+                        laengeB = 2
                     Else
-                        ffffLength = 1
+                        laengeB = 1
                     End If
-                    If IsNumeric(zaehlerpunkt.Substring(4 + ffffLength, 1)) And IsNumeric(zaehlerpunkt.Substring(5 + ffffLength, 1)) Then
-                        ffLength = 2
+                    If IsNumeric(zaehlerpunkt.Substring(4 + laengeB, 1)) And IsNumeric(zaehlerpunkt.Substring(5 + laengeB, 1)) Then
+                        laengeC = 2
                     Else
-                        ffLength = 1
+                        laengeC = 1
                     End If
-                    If IsNumeric(zaehlerpunkt.Substring(5 + ffffLength + ffLength, 1)) And IsNumeric(zaehlerpunkt.Substring(6 + ffffLength + ffLength, 1)) Then
-                        fLength = 2
+                    If IsNumeric(zaehlerpunkt.Substring(5 + laengeB + laengeC, 1)) And IsNumeric(zaehlerpunkt.Substring(6 + laengeB + laengeC, 1)) Then
+                        laengeD = 2
                     Else
-                        fLength = 1
+                        laengeD = 1
                     End If
 
                     'Messgröße rausfiltern
-                    zaehlerpunkt = allText.Substring(zeilenzhlPIA + 6, ffff) _
-                        & "-" & allText.Substring(zeilenzhlPIA + 8, ffffLength) _
-                        & ":" & allText.Substring(zeilenzhlPIA + 10 + ffffLength, ffLength) _
-                        & "." & allText.Substring(zeilenzhlPIA + 11 + ffffLength + ffLength, fLength) _
-                        & "." & allText.Substring(zeilenzhlPIA + 12 + ffffLength + ffLength + fLength, fff)
+                    zaehlerpunkt = allText.Substring(zeilenzhlPIA + 6, laengeA) _
+                        & "-" & allText.Substring(zeilenzhlPIA + 8, laengeB) _
+                        & ":" & allText.Substring(zeilenzhlPIA + 10 + laengeB, laengeC) _
+                        & "." & allText.Substring(zeilenzhlPIA + 11 + laengeB + laengeC, laengeD) _
+                        & "." & allText.Substring(zeilenzhlPIA + 12 + laengeB + laengeC + laengeD, laengeE)
                     'Die Zähler werden in das große Array geschrieben!
                     zaehlerListe.Add(zaehlerpunkt)
 
@@ -442,7 +442,7 @@ Partial Public Class Form1
                 End If
                 'if Label updaten
 
-                Invoke(Sub() ListBox1.Text = CInt(X + 1) & ". Tag wird geschrieben")
+                Invoke(Sub() ListBox1.Text = X + 1 & ". Tag wird geschrieben")
                 ueberpruefung = False
             Next ID3
 
