@@ -12,9 +12,9 @@ Partial Public Class Form1
     Private Sub excelConvert(ByVal locList As Object, ByVal allText As Object, ByVal dateiname As Object)
         Dim zeile As Integer = 0
         Dim umbruch As Integer = 0
-        Dim powlist1 As New List(Of String)
-        Dim power As String = ""
-        Dim pointer As Integer = 0
+        Dim zaehlpunktListe As New List(Of String)
+        Dim zaehlpunkt As String = ""
+        Dim startneu As Integer = 0
         ' For each LOC+ segment, the point ID is the 20 characters before the segment's closing
         ' apostrophe. Duplicates are kept once, so each point gets exactly one sheet.
         While allText.IndexOf("LOC+", zeile) > -1
@@ -28,25 +28,25 @@ Partial Public Class Form1
                 If allText.Substring(zeile - 20 - umbruch, 20).Contains(":") Then
                     umbruch = umbruch + 1
                 Else
-                    power = allText.Substring(zeile - 20 - umbruch, 20)
+                    zaehlpunkt = allText.Substring(zeile - 20 - umbruch, 20)
                     Exit Do
                 End If
             Loop
-            If Not powlist1.Contains(power) Then
-                powlist1.Add(power)
+            If Not zaehlpunktListe.Contains(zaehlpunkt) Then
+                zaehlpunktListe.Add(zaehlpunkt)
             End If
             zeile = zeile + 1
         End While
 
-        Dim kanoPositionen As New List(Of String)
+        Dim allText_teilweise As New List(Of String)
         zeile = 0
         Dim search As String = ""
         ' Cuts the text at the boundary before each following point. The list is zero-based, so
         ' Item(i) is the next point. On the last pass Item(i) is past the end, so the search falls
         ' back to the UNZ+ trailer.
-        For i As Integer = 1 To powlist1.Count
+        For i As Integer = 1 To zaehlpunktListe.Count
             Try
-                search = powlist1.Item(i)
+                search = zaehlpunktListe.Item(i)
             Catch ex As Exception
                 search = "UNZ+"
             End Try
@@ -65,18 +65,18 @@ Partial Public Class Form1
                 zeile = zeile + 1
             Loop
 
-            ' The last block runs from the previous cut to the end of the text, so kanoPositionen
+            ' The last block runs from the previous cut to the end of the text, so allText_teilweise
             ' ends with one entry per point, read as Item(i - 1).
-            If i = powlist1.Count Then
-                kanoPositionen.Add(allText.substring(pointer, allText.length - pointer))
+            If i = zaehlpunktListe.Count Then
+                allText_teilweise.Add(allText.substring(startneu, allText.length - startneu))
                 Exit For
             End If
             If i = 1 Then
-                kanoPositionen.Add(allText.substring(0, zeile + 1) & "zusetzlicher-30-Zeichen-Text")
+                allText_teilweise.Add(allText.substring(0, zeile + 1) & "zusetzlicher-30-Zeichen-Text")
             Else
-                kanoPositionen.Add(allText.substring(pointer, zeile - pointer + 1) & "zusetzlicher-30-Zeichen-Text")
+                allText_teilweise.Add(allText.substring(startneu, zeile - startneu + 1) & "zusetzlicher-30-Zeichen-Text")
             End If
-            pointer = zeile + 1
+            startneu = zeile + 1
         Next
 
         prozess1 = Process.GetProcesses
@@ -104,14 +104,14 @@ Partial Public Class Form1
         xlAppHidden.Workbooks.Add()
         xlBook = xlAppHidden.ActiveWorkbook
 
-        Dim prozess As Integer = 0
-        For i As Integer = 1 To powlist1.Count
+        Dim fortschritt As Integer = 0
+        For i As Integer = 1 To zaehlpunktListe.Count
             Try
                 ' Copying Tabelle3 before position i makes sheet i the new copy. Excel rejects
                 ' invalid sheet names, which is caught here and ends the conversion.
                 xlBook.Sheets("Tabelle3").copy(xlBook.Sheets(i))
                 xlSheet = xlBook.Sheets(i)
-                xlSheet.Name = powlist1.Item(i - 1)
+                xlSheet.Name = zaehlpunktListe.Item(i - 1)
             Catch
                 dialogZeigen(Function() MessageBox.Show(Me, "Zählpunktbezeichnung darf nur alphanumerische Zeichen beinhalten!", "Achtung!", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1))
                 prozessAbschliessen()
@@ -140,7 +140,7 @@ Partial Public Class Form1
             xlSheet.Range("A2").Value = "Zählpunktbezeichnung:"
             xlSheet.Range("A2:B2").Merge()
             xlSheet.Range("A2:B2").HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
-            xlSheet.Range("C2").Value = allText.Substring(allText.IndexOf(powlist1.Item(i - 1)) - 13, 33)
+            xlSheet.Range("C2").Value = allText.Substring(allText.IndexOf(zaehlpunktListe.Item(i - 1)) - 13, 33)
             xlSheet.Range("A3").Value = "Land:"
             xlSheet.Range("A3:B3").Merge()
             xlSheet.Range("A3:B3").HorizontalAlignment = Excel.XlHAlign.xlHAlignRight
@@ -162,7 +162,6 @@ Partial Public Class Form1
             xlSheet.Range("E1").Interior.ColorIndex = 17
             xlSheet.Range("E1").Value = "Legende:"
             xlSheet.Range("E1").Font.Bold = True
-            xlSheet.Range("E2:E5").HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
             xlSheet.Range("E2:E5").HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
 
             xlSheet.Range("E2").Interior.ColorIndex = 35
@@ -213,45 +212,45 @@ Partial Public Class Form1
                     Exit Sub
                 End If
                 ' The largest value is 24, so Byte is enough.
-                Dim xplor, Xplor2 As Byte
-                xplor = (z - 17) \ 4
-                Xplor2 = (z - 16) \ 4
-                Dim Mod1, Mod2 As Byte
-                Mod1 = (z - 17) Mod 4
-                Mod2 = (z - 16) Mod 4
-                Dim xStr, Xstr2 As String
-                Select Case Mod1
+                Dim stundeVon, stundeBis As Byte
+                stundeVon = (z - 17) \ 4
+                stundeBis = (z - 16) \ 4
+                Dim viertelVon, viertelBis As Byte
+                viertelVon = (z - 17) Mod 4
+                viertelBis = (z - 16) Mod 4
+                Dim minutenVon, minutenBis As String
+                Select Case viertelVon
                     Case 0
-                        xStr = "00"
+                        minutenVon = "00"
                     Case 1
-                        xStr = "15"
+                        minutenVon = "15"
                     Case 2
-                        xStr = "30"
+                        minutenVon = "30"
                     Case 3
-                        xStr = "45"
+                        minutenVon = "45"
                 End Select
-                Select Case Mod2
+                Select Case viertelBis
                     Case 0
-                        Xstr2 = "00"
+                        minutenBis = "00"
                     Case 1
-                        Xstr2 = "15"
+                        minutenBis = "15"
                     Case 2
-                        Xstr2 = "30"
+                        minutenBis = "30"
                     Case 3
-                        Xstr2 = "45"
+                        minutenBis = "45"
                 End Select
 
                 xlSheet.Cells(z, 1).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                 xlSheet.Cells(z, 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
-                If xplor < 10 Then
-                    xlSheet.Cells(z, 1).Value = ("0" & CStr(xplor) & ":" & xStr)
+                If stundeVon < 10 Then
+                    xlSheet.Cells(z, 1).Value = ("0" & stundeVon & ":" & minutenVon)
                 Else
-                    xlSheet.Cells(z, 1).Value = (CStr(xplor) & ":" & xStr)
+                    xlSheet.Cells(z, 1).Value = (stundeVon & ":" & minutenVon)
                 End If
-                If Xplor2 < 10 Then
-                    xlSheet.Cells(z, 2).Value = ("0" & CStr(Xplor2) & ":" & Xstr2)
+                If stundeBis < 10 Then
+                    xlSheet.Cells(z, 2).Value = ("0" & stundeBis & ":" & minutenBis)
                 Else
-                    xlSheet.Cells(z, 2).Value = (CStr(Xplor2) & ":" & Xstr2)
+                    xlSheet.Cells(z, 2).Value = (stundeBis & ":" & minutenBis)
                 End If
 
 
@@ -263,8 +262,8 @@ Partial Public Class Form1
             ' point. The original culture is restored both on cancel and on normal completion.
             thrd.CurrentCulture = New CultureInfo("en-US")
             Threading.Thread.Sleep(2000)
-            thread.ReportProgress(prozess, ("Vorbereitung zum Schreiben von Blatt " & CStr(i) & " läuft..."))
-            TagMessung(kanoPositionen.Item(i - 1), xlSheet, i, powlist1.Count, prozess)
+            thread.ReportProgress(fortschritt, ("Vorbereitung zum Schreiben von Blatt " & i & " läuft..."))
+            TagMessung(allText_teilweise.Item(i - 1), xlSheet, i, zaehlpunktListe.Count, fortschritt)
 
             If abbruch = True Then
                 thrd.CurrentCulture = thrdCultureInfo
@@ -274,8 +273,8 @@ Partial Public Class Form1
 
             ' Integer progress after each sheet. With 3 sheets, sheet 1 gives 1/3*100, which
             ' rounds to 33.
-            prozess = (i / powlist1.Count) * 100
-            thread.ReportProgress(prozess, (("Blatt ") & CStr(i) & " fertig... ok!"))
+            fortschritt = (i / zaehlpunktListe.Count) * 100
+            thread.ReportProgress(fortschritt, (("Blatt ") & i & " fertig... ok!"))
 
         Next
         ' The default sheets Tabelle1 to Tabelle3 must exist. The template Tabelle3 is removed
@@ -330,15 +329,15 @@ Partial Public Class Form1
 
         thread.ReportProgress(0, ("Excel im Hintergrund wird nun geschlossen..."))
 
-        NAR(xlSheet)
+        objektFreigeben(xlSheet)
         ' False closes the workbook without another save prompt. The file was already written if
         ' the user confirmed.
         xlBook.Close(False)
-        NAR(xlBook)
-        NAR(xlBooks)
+        objektFreigeben(xlBook)
+        objektFreigeben(xlBooks)
 
         xlAppHidden.Quit()
-        NAR(xlAppHidden)
+        objektFreigeben(xlAppHidden)
         System.GC.Collect()
         konverterStatus = ""
         Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
