@@ -11,31 +11,23 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub calcConvert(ByVal locList, ByVal allText, ByVal dateiname)
         Dim aktuelleZeile As Integer
-        Dim aktuelleZeileNeu As String = ""
-        Dim hour1, hour2 As String
-        Dim versatzzeichen, anzahlAltePosition As Integer
+        Dim zaehlpunkt As String = ""
+        Dim anzahlAltePosition As Integer
         Dim min1, min2 As String
-        Dim hour_min1 As Byte
-        Dim hour_min2 As Byte
         Dim hour1_2 As Byte
         Dim hour2_2 As Byte
         Dim min1_2 As Byte
         Dim min2_2 As Byte
-        Dim ende As Integer
-        Dim start As Integer
-        Dim equipment As Integer
+        Dim zeilenIndex As Integer
         Dim startneu As Integer
-        Dim altePositionListe As New List(Of String)
+        Dim zaehlpunktListe As New List(Of String)
         Dim aktuelleZeileTeil As String
-        Dim tempString As String
-        Dim fehlercode As Integer
         Dim i As Integer
         Dim calcDokument As Object
         Dim blatt As Object
-        Dim ec As Object
-        Dim konverterTeil As Object
+        Dim oDesktop As Object
+        Dim oServiceManager As Object
         Dim progress As Integer
-        Dim HG_Farbe As Object
 
 
         '-----------------------------------
@@ -54,7 +46,7 @@ Partial Public Class Form1
                 ' Take the 20 characters that end this many characters before the terminator. If
                 ' the window contains ":", it slides one more character left until it holds none.
                 If allText.Substring(aktuelleZeile - 20 - anzahlAltePosition, 20).Contains(":") = False Then
-                    aktuelleZeileNeu = allText.Substring(aktuelleZeile - 20 - anzahlAltePosition, 20)
+                    zaehlpunkt = allText.Substring(aktuelleZeile - 20 - anzahlAltePosition, 20)
                     Exit Do
                 Else
                     anzahlAltePosition = anzahlAltePosition + 1
@@ -63,8 +55,8 @@ Partial Public Class Form1
 
             ' Each identifier is kept only once, in order of first appearance. The number of
             ' entries decides how many blocks and sheets are made.
-            If altePositionListe.Contains(aktuelleZeileNeu) = False Then
-                altePositionListe.Add(aktuelleZeileNeu)
+            If zaehlpunktListe.Contains(zaehlpunkt) = False Then
+                zaehlpunktListe.Add(zaehlpunkt)
             End If
 
             ' Step past the terminator so the next search finds the following LOC+.
@@ -82,9 +74,9 @@ Partial Public Class Form1
 
         ' Item(i) is the identifier after the current one, used to find where this block ends. For
         ' i = Count the index is out of range, so "UNZ+" is searched for instead.
-        For i = 1 To altePositionListe.Count
+        For i = 1 To zaehlpunktListe.Count
             Try
-                aktuelleZeileTeil = altePositionListe.Item(i)
+                aktuelleZeileTeil = zaehlpunktListe.Item(i)
             Catch ex As Exception
                 aktuelleZeileTeil = "UNZ+"
             End Try
@@ -119,7 +111,7 @@ Partial Public Class Form1
             ' The last block runs from startneu to the end of the text. With a single identifier,
             ' i = 1 = Count, so this branch takes the whole text. Every other block ends with the
             ' fixed suffix.
-            If i = altePositionListe.Count Then
+            If i = zaehlpunktListe.Count Then
                 allText_teilweise.Add(allText.substring(startneu, allText.length - startneu))
                 Exit For
             ElseIf i = 1 Then
@@ -147,8 +139,8 @@ Partial Public Class Form1
 
         Try
             thread.ReportProgress(0, "Öffne Calc im Hintergrund...")
-            konverterTeil = CreateObject("com.sun.star.ServiceManager")
-            ec = konverterTeil.createInstance("com.sun.star.frame.Desktop")
+            oServiceManager = CreateObject("com.sun.star.ServiceManager")
+            oDesktop = oServiceManager.createInstance("com.sun.star.frame.Desktop")
 
             ' Removing the last list entry lets the "... ok!" message replace the pending "..."
             ' message. The list must not be empty here, or RemoveAt throws.
@@ -171,14 +163,12 @@ Partial Public Class Form1
         Dim oPropertyValueArray(0) As Object
         ' The "Hidden" property keeps the document invisible. The same array is passed again when
         ' storing.
-        oPropertyValueArray(0) = konverterTeil.Bridge_GetStruct("com.sun.star.beans.PropertyValue")
+        oPropertyValueArray(0) = oServiceManager.Bridge_GetStruct("com.sun.star.beans.PropertyValue")
         oPropertyValueArray(0).Name = "Hidden"
         oPropertyValueArray(0).Value = True
 
 
-        calcDokument = ec.loadComponentFromURL("private:factory/scalc", "_blank", 0, oPropertyValueArray)        'Wichtig:  übergibt die parameter um das Calcdokument unsichtbar zu schalten
-        Dim oDesktop As Object
-        Dim oLang As Object
+        calcDokument = oDesktop.loadComponentFromURL("private:factory/scalc", "_blank", 0, oPropertyValueArray)        'Wichtig:  übergibt die parameter um das Calcdokument unsichtbar zu schalten
 
         '--------------------------------------------------
         '------------Locale Informationen für NUM LIST-------
@@ -203,7 +193,7 @@ Partial Public Class Form1
 
         '--------Variablen für Schleife von Echte Matrix Arten
         progress = 0
-        For i = 1 To altePositionListe.Count
+        For i = 1 To zaehlpunktListe.Count
             Dim blattname As String = ""
 
             Try
@@ -211,7 +201,7 @@ Partial Public Class Form1
                 ' The sheet takes the identifier's name. Copies of "Tabelle3" go in from index 3
                 ' onward, after the three sheets the new document already has at indexes 0 to 2.
                 ' Any failure here is reported as a naming problem.
-                blattname = altePositionListe.Item(i - 1)
+                blattname = zaehlpunktListe.Item(i - 1)
 
                 calcDokument.Sheets.CopyByName("Tabelle3", blattname, i + 2)   'ganz wichtig! Indizes sind umgekehrt zu dem, was man sieht!!!
                 blatt = calcDokument.getSheets.getByIndex(i + 2) 'parameter = 1 beutetet blatt2 
@@ -248,7 +238,7 @@ Partial Public Class Form1
             ' locList needs at least five entries. Index 3 is not used. C2 holds the full ID of this
             ' sheet's point: the 13 characters before its name and the name; the other header values
             ' are the same on every sheet.
-            blatt.getCellRangeByName("C2").String = allText.Substring(allText.IndexOf(altePositionListe.Item(i - 1)) - 13, 33)
+            blatt.getCellRangeByName("C2").String = allText.Substring(allText.IndexOf(zaehlpunktListe.Item(i - 1)) - 13, 33)
             '------NAD------
             '+Postleitzahl+Land
             blatt.getCellRangeByName("A3:B3").Merge(True)
@@ -312,17 +302,17 @@ Partial Public Class Form1
             blatt.getCellRangeByName("B16").String = "bis"
 
             '----Werte Tabelle----
-            For equipment = 16 To 111
+            For zeilenIndex = 16 To 111
                 If abbruch = True Then
                     Exit Sub
                 End If
 
                 ' The end time uses the next row's index, so the last row's end hour becomes 24
                 ' rather than 00.
-                hour1_2 = (equipment - 16) \ 4
-                hour2_2 = (equipment - 15) \ 4
-                min1_2 = (equipment - 16) Mod 4
-                min2_2 = (equipment - 15) Mod 4
+                hour1_2 = (zeilenIndex - 16) \ 4
+                hour2_2 = (zeilenIndex - 15) \ 4
+                min1_2 = (zeilenIndex - 16) Mod 4
+                min2_2 = (zeilenIndex - 15) Mod 4
 
 
                 Select Case min1_2
@@ -348,22 +338,22 @@ Partial Public Class Form1
                 End Select
 
 
-                blatt.getCellByPosition(0, equipment).HoriJustify = 2 '2 bedeutet zentriert
+                blatt.getCellByPosition(0, zeilenIndex).HoriJustify = 2 '2 bedeutet zentriert
 
 
-                blatt.getCellByPosition(1, equipment).HoriJustify = 2
+                blatt.getCellByPosition(1, zeilenIndex).HoriJustify = 2
 
                 ' Pad hours below 10 with a leading zero so every time reads hh:mm.
                 If hour1_2 < 10 Then
-                    blatt.getCellByPosition(0, equipment).String = "0" & hour1_2 & ":" & min1
+                    blatt.getCellByPosition(0, zeilenIndex).String = "0" & hour1_2 & ":" & min1
                 Else
-                    blatt.getCellByPosition(0, equipment).String = hour1_2 & ":" & min1
+                    blatt.getCellByPosition(0, zeilenIndex).String = hour1_2 & ":" & min1
                 End If
 
                 If hour2_2 < 10 Then
-                    blatt.getCellByPosition(1, equipment).String = "0" & hour2_2 & ":" & min2
+                    blatt.getCellByPosition(1, zeilenIndex).String = "0" & hour2_2 & ":" & min2
                 Else
-                    blatt.getCellByPosition(1, equipment).String = hour2_2 & ":" & min2
+                    blatt.getCellByPosition(1, zeilenIndex).String = hour2_2 & ":" & min2
                 End If
 
             Next
@@ -373,7 +363,7 @@ Partial Public Class Form1
             thread.ReportProgress(progress, "Vorbereitung zum Schreiben von Blatt " & i & " läuft...")
             ' Blocks and identifiers were built in the same order, so block i-1 and sheet i belong
             ' to the same metering point.
-            TagMessung(allText_teilweise.Item(i - 1), blatt, i, altePositionListe.Count, progress)
+            TagMessung(allText_teilweise.Item(i - 1), blatt, i, zaehlpunktListe.Count, progress)
 
 
             If abbruch = True Then
@@ -383,7 +373,7 @@ Partial Public Class Form1
 
             ' Floating division rounded into an Integer. Example: sheet 2 of 3 gives 66.67, which
             ' becomes 67.
-            progress = ((i / altePositionListe.Count) * 100)                    'circa den letzten und den vorletzten
+            progress = ((i / zaehlpunktListe.Count) * 100)                    'circa den letzten und den vorletzten
             thread.ReportProgress(progress, "Blatt " & i & " fertig... ok!")
         Next
 
@@ -450,8 +440,8 @@ Partial Public Class Form1
 
         calcDokument = Nothing
         blatt = Nothing
-        ec = Nothing
-        konverterTeil = Nothing
+        oDesktop = Nothing
+        oServiceManager = Nothing
 
         konverterStatus = ""
         Invoke(Sub() ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1))
