@@ -59,7 +59,7 @@ Partial Public Class Form1
     '''<remarks>
     ''' Notwendig f黵 einen korrekten Arbeitsspeicher
     '''</remarks>
-    Private Sub NAR(ByVal o As Object)
+    Private Sub objektFreigeben(ByVal o As Object)
         ' ReleaseComObject throws for objects that are not COM wrappers; the empty Catch lets
         ' callers pass any object here.
         Try
@@ -189,21 +189,15 @@ Partial Public Class Form1
 
 
     Public Sub SetProgressBackColor(ByVal pb As ProgressBar, ByVal c As Color)
-        Dim red As Integer = Convert.ToInt32(c.R)
-        Dim green As Integer = Convert.ToInt32(c.G)
-        Dim blue As Integer = Convert.ToInt32(c.B)
         ' ToWin32 packs the color as 0x00BBGGRR and drops alpha; for example RGB(255, 128, 0)
         ' gives &H0080FF (33023).
-        Dim win32color As Integer = ColorTranslator.ToWin32(Color.FromArgb(red, green, blue))
+        Dim win32color As Integer = ColorTranslator.ToWin32(c)
 
         SendMessage(pb.Handle, PBM_SETBKCOLOR, 0, win32color)
     End Sub
 
     Public Sub SetProgressForeColor(ByVal pb As ProgressBar, ByVal c As Color)
-        Dim red As Integer = Convert.ToInt32(c.R)
-        Dim green As Integer = Convert.ToInt32(c.G)
-        Dim blue As Integer = Convert.ToInt32(c.B)
-        Dim win32color As Integer = ColorTranslator.ToWin32(Color.FromArgb(red, green, blue))
+        Dim win32color As Integer = ColorTranslator.ToWin32(c)
 
         SendMessage(pb.Handle, PBM_SETBARCOLOR, 0, win32color)
     End Sub

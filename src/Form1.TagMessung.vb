@@ -278,7 +278,7 @@ Partial Public Class Form1
                     ' three LIN+ segments therefore ends up as three equal entries, one per
                     ' column. The Byte counter limits this to 257 LIN+ segments per day; a larger
                     ' bound raises an overflow.
-                    For pokal As Byte = 0 To (positionAktuelleSpalte - 2)
+                    For kopie As Byte = 0 To (positionAktuelleSpalte - 2)
                         allTage.Add(allTage(allTage.Count - 1))
                     Next
                 End If
@@ -502,7 +502,7 @@ Partial Public Class Form1
                         oSheet.Cells(13, aktueleSpalte + 2).Interior.ColorIndex = 1
                         oSheet.Cells(13, aktueleSpalte + 2).Font.ColorIndex = 6
                     End If
-                    oSheet.Cells(i, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center 
+                    oSheet.Cells(i, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                 Next i
 
                 '----------------------------------------------------------
@@ -532,14 +532,14 @@ Partial Public Class Form1
 
                 oSheet.Cells(14, aktueleSpalte + 2).Interior.ColorIndex = 27
                 oSheet.Cells(14, aktueleSpalte + 2).Font.Bold = True
-                oSheet.Cells(14, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
+                oSheet.Cells(14, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                 oSheet.Cells(14, aktueleSpalte + 2).Value = allTage.Item(aktueleSpalte - 1)
 
                 'schreibe die grauen Spalten für Y,X-Bezeichnung (1.Spalte) und Min (2.Spalte)
                 oSheet.Cells(15, aktueleSpalte + 2).Interior.ColorIndex = 15
                 oSheet.Cells(16, aktueleSpalte + 2).Interior.ColorIndex = 15
                 oSheet.Cells(16, aktueleSpalte + 2).Font.Bold = True
-                oSheet.Cells(16, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
+                oSheet.Cells(16, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                 oSheet.Cells(16, aktueleSpalte + 2).Value = kanalBeschreibungArr.Item(aktueleSpalte - 1)
 
                 '----------------------------------------------------------
@@ -578,16 +578,16 @@ Partial Public Class Form1
                             oSheet.Cells(tagesQHzaehler + If(tagesQHzaehler < 8, 17, 21), aktueleSpalte + 2).Interior.ColorIndex = 3
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         End If
-                        oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
+                        oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                         oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).NumberFormat = "General"
                         ' The per-value alignment and number format reach only row 91 + 17 = 108,
                         ' but the shifted values end at 91 + 21 = 112. Rows 109 to 112 therefore
                         ' get them here; their fill comes from their own status codes above.
                         If tagesQHzaehler = 91 Then
-                            oSheet.Cells(tagesQHzaehler + 18, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
-                            oSheet.Cells(tagesQHzaehler + 19, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
-                            oSheet.Cells(tagesQHzaehler + 20, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
-                            oSheet.Cells(tagesQHzaehler + 21, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
+                            oSheet.Cells(tagesQHzaehler + 18, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                            oSheet.Cells(tagesQHzaehler + 19, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                            oSheet.Cells(tagesQHzaehler + 20, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
+                            oSheet.Cells(tagesQHzaehler + 21, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                             oSheet.Cells(tagesQHzaehler + 18, aktueleSpalte + 2).NumberFormat = "General"
                             oSheet.Cells(tagesQHzaehler + 19, aktueleSpalte + 2).NumberFormat = "General"
                             oSheet.Cells(tagesQHzaehler + 20, aktueleSpalte + 2).NumberFormat = "General"
@@ -635,7 +635,7 @@ Partial Public Class Form1
                             kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).Substring(0, kumuTexte(aktueleSpalte - 1)(tagesQHzaehler).IndexOf("+", 1))
                         End If
 
-                        oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).HorizontalAlignment = -4108    ' Center
+                        oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                         oSheet.Cells(tagesQHzaehler + 17, aktueleSpalte + 2).NumberFormat = "General"
 
                         kumuTexte(aktueleSpalte - 1)(tagesQHzaehler) = Regex.Match(kumuTexte(aktueleSpalte - 1)(tagesQHzaehler), "\b[0-9,.]+\b").Captures(0).Value
